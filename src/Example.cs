@@ -6,6 +6,7 @@ using ABTools.License;
 using System.Security.Cryptography;
 using System.IO;
 using System.Xml.Serialization;
+using License = ABTools.License.License;
 
 namespace ExampleForUsingLicenseDLL
 {
@@ -196,15 +197,15 @@ namespace ExampleForUsingLicenseDLL
 
             // Remove release directory
             strResult = Application.StartupPath;
-            // Three trailing folders are cut, so "C:\a\b\c\d\e" becomes "C:\a\b". With fewer than
-            // three backslashes, LastIndexOf returns -1 and Substring throws.
-            strResult = strResult.Substring(0, strResult.LastIndexOf(@"\"));
+            // Three trailing folders are cut at the platform's directory separator, so
+            // "C:\a\b\c\d\e" becomes "C:\a\b".
+            strResult = strResult.Substring(0, strResult.LastIndexOf(Path.DirectorySeparatorChar));
 
             // Remove configuration name directory
-            strResult = strResult.Substring(0, strResult.LastIndexOf(@"\"));
+            strResult = strResult.Substring(0, strResult.LastIndexOf(Path.DirectorySeparatorChar));
 
             // Remove the solution folder
-            strResult = strResult.Substring(0, strResult.LastIndexOf(@"\"));
+            strResult = strResult.Substring(0, strResult.LastIndexOf(Path.DirectorySeparatorChar));
 
             return strResult;
         }

@@ -224,8 +224,8 @@ Partial Public Class frmExample
 		Dim strPath As String
 
 		strPath = System.Windows.Forms.Application.StartupPath
-		strPath = strPath.Substring(0, strPath.LastIndexOf("\"))
-		strPath = strPath.Substring(0, strPath.LastIndexOf("\"))
+		strPath = strPath.Substring(0, strPath.LastIndexOf(Path.DirectorySeparatorChar))
+		strPath = strPath.Substring(0, strPath.LastIndexOf(Path.DirectorySeparatorChar))
 
 		Return strPath
 	End Function
