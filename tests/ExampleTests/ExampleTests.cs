@@ -5,6 +5,7 @@ using System.Linq;
 using System.Windows.Forms;
 using System.Xml.Serialization;
 using NUnit.Framework;
+using License = ABTools.License.License;
 
 namespace ExampleForUsingLicenseDLL
 {
@@ -84,8 +85,9 @@ namespace ExampleForUsingLicenseDLL
             start(frmExample => click(frmExample, "cmdShowRegistrationDialog"));
             StringAssert.Contains("LicenseID=KEY-1&", strOrderUrl);
             CollectionAssert.Contains(lstDialogs, "Registration");
-            Assert.AreEqual("KEY-1", load().CustomerData.strLicenseKey);
-            Assert.AreEqual("Jane Doe", load().CustomerData.strLicenseeName);
+            License.structCustomerData objCustomerData = load().CustomerData;
+            Assert.AreEqual("KEY-1", objCustomerData.strLicenseKey);
+            Assert.AreEqual("Jane Doe", objCustomerData.strLicenseeName);
         }
 
         [Test]

@@ -64,8 +64,9 @@ Namespace ExampleForUsingLicenseDLL
 		start(Sub(frmExample) click(frmExample, "cmdShowRegistrationDialog"))
 		StringAssert.Contains("LicenseID=KEY-1&", strOrderUrl)
 		CollectionAssert.Contains(lstDialogs, "Registration")
-		Assert.AreEqual("KEY-1", load().CustomerData.strLicenseKey)
-		Assert.AreEqual("Jane Doe", load().CustomerData.strLicenseeName)
+		Dim objCustomerData As ABTools.License.License.structCustomerData = load().CustomerData
+		Assert.AreEqual("KEY-1", objCustomerData.strLicenseKey)
+		Assert.AreEqual("Jane Doe", objCustomerData.strLicenseeName)
 	End Sub
 
 	<Test()> Public Sub SystemTimeInTheFutureShowsWarningAndSaves()
