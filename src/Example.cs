@@ -1,12 +1,10 @@
 using System;
-using System.ComponentModel;
 using System.Text;
 using System.Windows.Forms;
 using ABTools.License;
 using System.Security.Cryptography;
 using System.IO;
 using System.Xml.Serialization;
-using License = ABTools.License.License;
 
 namespace ExampleForUsingLicenseDLL
 {

@@ -1,8 +1,5 @@
 using System;
 using System.Windows.Forms;
-using System.Security.Cryptography;
-using System.Xml.Serialization;
-using ABTools.License;
 
 namespace ExampleForUsingLicenseDLL
 {
