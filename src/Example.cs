@@ -39,9 +39,9 @@ namespace ExampleForUsingLicenseDLL
             {
                 // On first start the customer data holds only the demo license key, and its other
                 // fields keep their defaults.
-                License.structCustomerData objDemoLicenseKey = new License.structCustomerData();
-                objDemoLicenseKey.strLicenseKey = DEMO_LICENSE_KEY;
-                objPersistence.CustomerData = objDemoLicenseKey;
+                License.structCustomerData objDemoCustomerData = new License.structCustomerData();
+                objDemoCustomerData.strLicenseKey = DEMO_LICENSE_KEY;
+                objPersistence.CustomerData = objDemoCustomerData;
             }
             else
             {
@@ -179,11 +179,11 @@ namespace ExampleForUsingLicenseDLL
 
             // Return value as readable string
             StringBuilder objHashValue = new StringBuilder();
-            foreach (Byte arrHashValue in arrHash)
+            foreach (Byte bytHashPart in arrHash)
             {
                 // X2 writes two uppercase hex digits per byte, so the 16-byte MD5 result becomes
                 // 32 characters.
-                objHashValue.Append(string.Format("{0:X2}", arrHashValue));
+                objHashValue.Append(string.Format("{0:X2}", bytHashPart));
             }
 
             return objHashValue.ToString();
@@ -230,13 +230,13 @@ namespace ExampleForUsingLicenseDLL
         private void savePersistenceData()
         {
             // FileMode.Create truncates an existing file, so each save rewrites it completely.
-            FileStream objBuffer = new FileStream(strPathToPersistenceFile, FileMode.Create, FileAccess.Write);
-            objBuffer.Position = objBuffer.Length;
+            FileStream objFileStream = new FileStream(strPathToPersistenceFile, FileMode.Create, FileAccess.Write);
+            objFileStream.Position = objFileStream.Length;
 
             XmlSerializer objSerializer = new XmlSerializer(objPersistence.GetType());
-            objSerializer.Serialize(objBuffer, objPersistence);
+            objSerializer.Serialize(objFileStream, objPersistence);
 
-            objBuffer.Close();
+            objFileStream.Close();
         }
     }
 }
