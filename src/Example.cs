@@ -155,8 +155,7 @@ namespace ExampleForUsingLicenseDLL
                 case LicenseMode.LICENSE_MODE_TRIAL:
                     txtInfo.Text += "\r\nThe user has a testing license.";
 
-                    string strDaysToExpiration = null;
-                    strDaysToExpiration = objLicense.getNumberOfDaysToExpiration().ToString();
+                    string strDaysToExpiration = objLicense.getNumberOfDaysToExpiration().ToString();
 
                     txtInfo.Text += "\r\nThe License expires in " + strDaysToExpiration + " days.";
 
@@ -171,10 +170,9 @@ namespace ExampleForUsingLicenseDLL
         {
             FileStream objFileStream = new FileStream(strFile, FileMode.Open, FileAccess.Read);
             MD5CryptoServiceProvider objMd5Provider = new MD5CryptoServiceProvider();
-            Byte[] arrHash = null;
 
             // Hash file stream
-            arrHash = objMd5Provider.ComputeHash(objFileStream);
+            Byte[] arrHash = objMd5Provider.ComputeHash(objFileStream);
             if ((arrHash == null) || (arrHash.Length == 0)) return string.Empty;
 
             // Return value as readable string
@@ -191,10 +189,8 @@ namespace ExampleForUsingLicenseDLL
 
         private string getRTFPath()
         {
-            string strResult = null;
-
             // Remove release directory
-            strResult = Application.StartupPath;
+            string strResult = Application.StartupPath;
             // Three trailing folders are cut at the platform's directory separator, so
             // "C:\a\b\c\d\e" becomes "C:\a\b".
             strResult = strResult.Substring(0, strResult.LastIndexOf(Path.DirectorySeparatorChar));
